@@ -51,7 +51,7 @@ Public Class StandardAddInServer
         'addin when the user clicks the control.
 
         'Button 1
-        oStdPicture = Support.IconToIPicture(My.Resources.One)
+        oStdPicture = Support.IconToIPicture(Global.My.Resources.One)
 
         m_button1Def = oControlDefs.AddButtonDefinition( _
            "One", _
@@ -64,7 +64,7 @@ Public Class StandardAddInServer
            ButtonDisplay:=Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
         'Button 2
-        oStdPicture = Support.IconToIPicture(My.Resources.Two)
+        oStdPicture = Support.IconToIPicture(Global.My.Resources.Two)
 
         m_button2Def = oControlDefs.AddButtonDefinition( _
            "Two", _
@@ -77,7 +77,7 @@ Public Class StandardAddInServer
            ButtonDisplay:=Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
         'Button 3
-        oStdPicture = Support.IconToIPicture(My.Resources.Three)
+        oStdPicture = Support.IconToIPicture(Global.My.Resources.Three)
 
         m_button3Def = oControlDefs.AddButtonDefinition( _
            "Three", _
@@ -90,7 +90,7 @@ Public Class StandardAddInServer
            ButtonDisplay:=Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
         'Button 4
-        oStdPicture = Support.IconToIPicture(My.Resources.Four)
+        oStdPicture = Support.IconToIPicture(Global.My.Resources.Four)
 
         m_button4Def = oControlDefs.AddButtonDefinition( _
            "Four", _
@@ -103,7 +103,7 @@ Public Class StandardAddInServer
            ButtonDisplay:=Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
         'Button 5
-        oStdPicture = Support.IconToIPicture(My.Resources.Five)
+        oStdPicture = Support.IconToIPicture(Global.My.Resources.Five)
 
         m_button5Def = oControlDefs.AddButtonDefinition( _
            "Five", _
@@ -116,7 +116,7 @@ Public Class StandardAddInServer
            ButtonDisplay:=Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
         'Button 6
-        oStdPicture = Support.IconToIPicture(My.Resources.Six)
+        oStdPicture = Support.IconToIPicture(Global.My.Resources.Six)
 
         m_button6Def = oControlDefs.AddButtonDefinition( _
            "Six", _
