@@ -47,9 +47,9 @@ Public Class LoadTests
     <Theory>
     <InlineData(GetType(Classic), "Classic UI Demo", "UISample", "UISample")>
     <InlineData(GetType(Ribbon), "Ribbon UI Demo", "UIRibbonSampleCategory", "UIRibbonSample")>
-    Public Sub LaterLoadDefinesTheButtonsAndPlacesNothing(ByVal addIn As Type, ByVal category As String, ByVal categoryName As String, ByVal prefix As String)
+    Public Sub LaterLoadDefinesTheButtonsAndPlacesNothing(ByVal addIn As Type, ByVal categoryDisplayName As String, ByVal categoryInternalName As String, ByVal prefix As String)
         Dim application As Inventor.Application = Load(addIn, False)
-        AssertDefined(application, category, categoryName, prefix, False)
+        AssertDefined(application, categoryDisplayName, categoryInternalName, prefix, False)
         Dim ui As Inventor.UserInterfaceManager = application.UserInterfaceManager
         Dim environment As Inventor.Environment = ui.Environments("AMxAssemblyEnvironment")
         Assert.Empty(environment.PanelBar.DefaultCommandBar.Controls)
@@ -86,14 +86,14 @@ Public Class LoadTests
     ''' The six buttons, named "One".."Six" with their icons, both defined and in the category,
     ''' and the macro definition on a first load only.
     ''' </summary>
-    Private Shared Sub AssertDefined(ByVal application As Inventor.Application, ByVal category As String, _
-                                     ByVal categoryName As String, ByVal prefix As String, ByVal firstTime As Boolean)
+    Private Shared Sub AssertDefined(ByVal application As Inventor.Application, ByVal categoryDisplayName As String, _
+                                     ByVal categoryInternalName As String, ByVal prefix As String, ByVal firstTime As Boolean)
         Dim definitions As Inventor.ControlDefinitions = application.CommandManager.ControlDefinitions
         Dim buttons() As Inventor.ControlDefinition = Numbers.Select(Function(number) definitions(prefix & number)).ToArray()
         Assert.Equal(Numbers, buttons.Select(Function(definition) definition.DisplayName))
-        Assert.All(buttons, Sub(definition) Assert.IsAssignableFrom(Of stdole.IPictureDisp)(CType(definition, Inventor.ButtonDefinition).StandardIcon))
-        Dim commandCategory As Inventor.CommandCategory = application.CommandManager.CommandCategories(categoryName)
-        Assert.Equal(category, commandCategory.DisplayName)
+        Assert.All(buttons, Sub(definition) Assert.True(CType(CType(definition, Inventor.ButtonDefinition).StandardIcon, stdole.IPictureDisp).Width > 0))
+        Dim commandCategory As Inventor.CommandCategory = application.CommandManager.CommandCategories(categoryInternalName)
+        Assert.Equal(categoryDisplayName, commandCategory.DisplayName)
         Assert.Equal(buttons, commandCategory)
         Assert.Equal(firstTime, definitions.Any(Function(definition) TypeOf definition Is Inventor.MacroControlDefinition AndAlso definition.InternalName = "Module1.Test"))
     End Sub
