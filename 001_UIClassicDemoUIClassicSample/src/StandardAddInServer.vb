@@ -245,12 +245,12 @@ Public Class StandardAddInServer
 	<ComRegisterFunction()> _
 	Public Shared Sub Register(ByVal t As Type)
 		Dim clsid As Microsoft.Win32.RegistryKey
-		Dim restorePoint As Microsoft.Win32.RegistryKey
+		Dim subKey As Microsoft.Win32.RegistryKey
 		Dim mainkey As Microsoft.Win32.RegistryKey
 
 		mainkey = Microsoft.Win32.Registry.ClassesRoot
 		clsid = Nothing
-		restorePoint = Nothing
+		subKey = Nothing
 
 		Try
 			' The key is HKCR\CLSID\{guid}. AddInGuid throws if the type has no GuidAttribute,
@@ -258,26 +258,26 @@ Public Class StandardAddInServer
 			clsid = mainkey.CreateSubKey("CLSID\" & AddInGuid(t))
 			clsid.SetValue(Nothing, "Classic UI Demo")
 			' Unregister deletes this same category path, so the two strings must match.
-			restorePoint = clsid.CreateSubKey("Implemented Categories\{39AD2B5C-7A29-11D6-8E0A-0010B541CAA8}")
-			restorePoint.Close()
-			restorePoint = clsid.CreateSubKey("Settings")
-			restorePoint.SetValue("AddInType", "Standard")
-			restorePoint.SetValue("LoadOnStartUp", "1")
-			restorePoint.SetValue("SupportedSoftwareVersionGreaterThan", "12..")
+			subKey = clsid.CreateSubKey("Implemented Categories\{39AD2B5C-7A29-11D6-8E0A-0010B541CAA8}")
+			subKey.Close()
+			subKey = clsid.CreateSubKey("Settings")
+			subKey.SetValue("AddInType", "Standard")
+			subKey.SetValue("LoadOnStartUp", "1")
+			subKey.SetValue("SupportedSoftwareVersionGreaterThan", "12..")
 			' Version is written as a DWORD, while the other settings are written as strings.
-			restorePoint.SetValue("Version", 1)
-			restorePoint.Close()
-			restorePoint = clsid.CreateSubKey("Description")
-			restorePoint.SetValue(Nothing, "Demonstrates all of the UI functionality in the ""classic"" interface.")
+			subKey.SetValue("Version", 1)
+			subKey.Close()
+			subKey = clsid.CreateSubKey("Description")
+			subKey.SetValue(Nothing, "Demonstrates all of the UI functionality in the ""classic"" interface.")
 
 		Catch ex As System.Exception
 			' Any registry failure shows up only as a failed trace assertion. Registration
 			' itself still returns normally.
 			System.Diagnostics.Trace.Assert(False)
 		Finally
-			' restorePoint is reused for each subkey. Earlier ones are closed as they are
+			' subKey is reused for each subkey. Earlier ones are closed as they are
 			' replaced, and this closes the last one opened.
-			If Not restorePoint Is Nothing Then restorePoint.Close()
+			If Not subKey Is Nothing Then subKey.Close()
 			If Not clsid Is Nothing Then clsid.Close()
 			If Not mainkey Is Nothing Then mainkey.Close()
 		End Try
