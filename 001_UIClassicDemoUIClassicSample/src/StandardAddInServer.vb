@@ -43,7 +43,7 @@ Public Class StandardAddInServer
 		' IconToIPicture turns the .NET Icon into the OLE picture type the COM API takes. The
 		' same variable is reused for each definition, since each call receives the picture
 		' when it is made.
-		myPictureDisp = CType(Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.One), stdole.IPictureDisp)
+		myPictureDisp = Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.One)
 		' The client id argument is this class's GUID in braces, the same string AddInGuid
 		' builds. The definitions, category and command bar all repeat it and must stay in
 		' step with the class attribute.
@@ -56,7 +56,7 @@ Public Class StandardAddInServer
 													   myPictureDisp, , _
 													   Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
-		myPictureDisp = CType(Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Two), stdole.IPictureDisp)
+		myPictureDisp = Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Two)
 		m_button2Def = controlDefs.AddButtonDefinition("Two", _
 													   "UISampleTwo", _
 													   Inventor.CommandTypesEnum.kNonShapeEditCmdType, _
@@ -66,7 +66,7 @@ Public Class StandardAddInServer
 													   myPictureDisp, , _
 													   Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
-		myPictureDisp = CType(Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Three), stdole.IPictureDisp)
+		myPictureDisp = Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Three)
 		m_button3Def = controlDefs.AddButtonDefinition("Three", _
 													   "UISampleThree", _
 													   Inventor.CommandTypesEnum.kNonShapeEditCmdType, _
@@ -76,7 +76,7 @@ Public Class StandardAddInServer
 													   myPictureDisp, , _
 													   Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
-		myPictureDisp = CType(Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Four), stdole.IPictureDisp)
+		myPictureDisp = Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Four)
 		m_button4Def = controlDefs.AddButtonDefinition("Four", _
 													   "UISampleFour", _
 													   Inventor.CommandTypesEnum.kNonShapeEditCmdType, _
@@ -86,7 +86,7 @@ Public Class StandardAddInServer
 													   myPictureDisp, , _
 													   Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
-		myPictureDisp = CType(Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Five), stdole.IPictureDisp)
+		myPictureDisp = Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Five)
 		m_button5Def = controlDefs.AddButtonDefinition("Five", _
 													   "UISampleFive", _
 													   Inventor.CommandTypesEnum.kNonShapeEditCmdType, _
@@ -96,7 +96,7 @@ Public Class StandardAddInServer
 													   myPictureDisp, , _
 													   Inventor.ButtonDisplayEnum.kDisplayTextInLearningMode)
 
-		myPictureDisp = CType(Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Six), stdole.IPictureDisp)
+		myPictureDisp = Microsoft.VisualBasic.Compatibility.VB6.IconToIPicture(My.Resources.Six)
 		m_button6Def = controlDefs.AddButtonDefinition("Six", _
 													   "UISampleSix", _
 													   Inventor.CommandTypesEnum.kNonShapeEditCmdType, _
