@@ -312,14 +312,8 @@ Public Class StandardAddInServer
 
         Catch
         Finally
-            If (regKey Is Nothing) Then
-            Else
-                regKey.Close()
-            End If
-            If (classesRegKey Is Nothing) Then
-            Else
-                classesRegKey.Close()
-            End If
+            If Not regKey Is Nothing Then regKey.Close()
+            If Not classesRegKey Is Nothing Then classesRegKey.Close()
         End Try
 
     End Sub
